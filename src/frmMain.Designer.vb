@@ -1,0 +1,403 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    'フォームがコンポーネントの一覧をクリーンアップするために dispose をオーバーライドします。
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Windows フォーム デザイナーで必要です。
+    Private components As System.ComponentModel.IContainer
+
+    'メモ: 以下のプロシージャは Windows フォーム デザイナーで必要です。
+    'Windows フォーム デザイナーを使用して変更できます。  
+    'コード エディターを使って変更しないでください。
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmMain))
+        Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
+        Me.mnuFile = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuFileEnd = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuTool = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuToolORCA = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripSeparator()
+        Me.mnuToolOption = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuHelp = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuHelpManual = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem3 = New System.Windows.Forms.ToolStripSeparator()
+        Me.mnuHelpAbout = New System.Windows.Forms.ToolStripMenuItem()
+        Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
+        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
+        Me.Label4 = New System.Windows.Forms.Label()
+        Me.txtSCount = New System.Windows.Forms.TextBox()
+        Me.cmdSearch = New System.Windows.Forms.Button()
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.txtSDay2 = New GarrolioDateTimePicker.GarrolioDateTimePicker()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.txtSDay1 = New GarrolioDateTimePicker.GarrolioDateTimePicker()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.Panel1 = New System.Windows.Forms.Panel()
+        Me.cmdEnd = New System.Windows.Forms.Button()
+        Me.GroupBox2 = New System.Windows.Forms.GroupBox()
+        Me.dgvData = New System.Windows.Forms.DataGridView()
+        Me.GroupBox3 = New System.Windows.Forms.GroupBox()
+        Me.dgvData2 = New System.Windows.Forms.DataGridView()
+        Me.Panel2 = New System.Windows.Forms.Panel()
+        Me.cmdOut = New System.Windows.Forms.Button()
+        Me.ToolStripMenuItem2 = New System.Windows.Forms.ToolStripSeparator()
+        Me.mnuHelpVerUp = New System.Windows.Forms.ToolStripMenuItem()
+        Me.MenuStrip1.SuspendLayout()
+        Me.TableLayoutPanel1.SuspendLayout()
+        Me.GroupBox1.SuspendLayout()
+        Me.Panel1.SuspendLayout()
+        Me.GroupBox2.SuspendLayout()
+        CType(Me.dgvData, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.GroupBox3.SuspendLayout()
+        CType(Me.dgvData2, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.Panel2.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'MenuStrip1
+        '
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile, Me.mnuTool, Me.mnuHelp})
+        Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
+        Me.MenuStrip1.Name = "MenuStrip1"
+        Me.MenuStrip1.Size = New System.Drawing.Size(878, 26)
+        Me.MenuStrip1.TabIndex = 0
+        Me.MenuStrip1.Text = "MenuStrip1"
+        '
+        'mnuFile
+        '
+        Me.mnuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFileEnd})
+        Me.mnuFile.Name = "mnuFile"
+        Me.mnuFile.Size = New System.Drawing.Size(85, 22)
+        Me.mnuFile.Text = "ファイル(&F)"
+        '
+        'mnuFileEnd
+        '
+        Me.mnuFileEnd.Name = "mnuFileEnd"
+        Me.mnuFileEnd.Size = New System.Drawing.Size(118, 22)
+        Me.mnuFileEnd.Text = "終了(&X)"
+        '
+        'mnuTool
+        '
+        Me.mnuTool.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuToolORCA, Me.ToolStripMenuItem1, Me.mnuToolOption})
+        Me.mnuTool.Name = "mnuTool"
+        Me.mnuTool.Size = New System.Drawing.Size(74, 22)
+        Me.mnuTool.Text = "ツール(&T)"
+        '
+        'mnuToolORCA
+        '
+        Me.mnuToolORCA.Name = "mnuToolORCA"
+        Me.mnuToolORCA.Size = New System.Drawing.Size(155, 22)
+        Me.mnuToolORCA.Text = "ORCA設定(&S)"
+        '
+        'ToolStripMenuItem1
+        '
+        Me.ToolStripMenuItem1.Name = "ToolStripMenuItem1"
+        Me.ToolStripMenuItem1.Size = New System.Drawing.Size(152, 6)
+        '
+        'mnuToolOption
+        '
+        Me.mnuToolOption.Enabled = False
+        Me.mnuToolOption.Name = "mnuToolOption"
+        Me.mnuToolOption.Size = New System.Drawing.Size(155, 22)
+        Me.mnuToolOption.Text = "オプション(&O)"
+        '
+        'mnuHelp
+        '
+        Me.mnuHelp.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuHelpManual, Me.ToolStripMenuItem3, Me.mnuHelpAbout, Me.ToolStripMenuItem2, Me.mnuHelpVerUp})
+        Me.mnuHelp.Name = "mnuHelp"
+        Me.mnuHelp.Size = New System.Drawing.Size(75, 22)
+        Me.mnuHelp.Text = "ヘルプ(&H)"
+        '
+        'mnuHelpManual
+        '
+        Me.mnuHelpManual.Name = "mnuHelpManual"
+        Me.mnuHelpManual.Size = New System.Drawing.Size(216, 22)
+        Me.mnuHelpManual.Text = "オンラインマニュアル(&M)"
+        '
+        'ToolStripMenuItem3
+        '
+        Me.ToolStripMenuItem3.Name = "ToolStripMenuItem3"
+        Me.ToolStripMenuItem3.Size = New System.Drawing.Size(213, 6)
+        '
+        'mnuHelpAbout
+        '
+        Me.mnuHelpAbout.Name = "mnuHelpAbout"
+        Me.mnuHelpAbout.Size = New System.Drawing.Size(216, 22)
+        Me.mnuHelpAbout.Text = "バージョン情報(&A)"
+        '
+        'TableLayoutPanel1
+        '
+        Me.TableLayoutPanel1.ColumnCount = 2
+        Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
+        Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 120.0!))
+        Me.TableLayoutPanel1.Controls.Add(Me.GroupBox1, 0, 0)
+        Me.TableLayoutPanel1.Controls.Add(Me.Panel1, 1, 0)
+        Me.TableLayoutPanel1.Controls.Add(Me.GroupBox2, 0, 1)
+        Me.TableLayoutPanel1.Controls.Add(Me.GroupBox3, 0, 2)
+        Me.TableLayoutPanel1.Controls.Add(Me.Panel2, 1, 1)
+        Me.TableLayoutPanel1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TableLayoutPanel1.Location = New System.Drawing.Point(0, 26)
+        Me.TableLayoutPanel1.Name = "TableLayoutPanel1"
+        Me.TableLayoutPanel1.RowCount = 3
+        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Absolute, 67.0!))
+        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
+        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Absolute, 101.0!))
+        Me.TableLayoutPanel1.Size = New System.Drawing.Size(878, 625)
+        Me.TableLayoutPanel1.TabIndex = 1
+        '
+        'GroupBox1
+        '
+        Me.GroupBox1.Controls.Add(Me.Label4)
+        Me.GroupBox1.Controls.Add(Me.txtSCount)
+        Me.GroupBox1.Controls.Add(Me.cmdSearch)
+        Me.GroupBox1.Controls.Add(Me.Label3)
+        Me.GroupBox1.Controls.Add(Me.txtSDay2)
+        Me.GroupBox1.Controls.Add(Me.Label2)
+        Me.GroupBox1.Controls.Add(Me.txtSDay1)
+        Me.GroupBox1.Controls.Add(Me.Label1)
+        Me.GroupBox1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.GroupBox1.Location = New System.Drawing.Point(3, 3)
+        Me.GroupBox1.Name = "GroupBox1"
+        Me.GroupBox1.Size = New System.Drawing.Size(752, 61)
+        Me.GroupBox1.TabIndex = 0
+        Me.GroupBox1.TabStop = False
+        Me.GroupBox1.Text = "発行条件"
+        '
+        'Label4
+        '
+        Me.Label4.AutoSize = True
+        Me.Label4.Location = New System.Drawing.Point(474, 24)
+        Me.Label4.Name = "Label4"
+        Me.Label4.Size = New System.Drawing.Size(37, 15)
+        Me.Label4.TabIndex = 6
+        Me.Label4.Text = "以上"
+        '
+        'txtSCount
+        '
+        Me.txtSCount.Location = New System.Drawing.Point(420, 21)
+        Me.txtSCount.Name = "txtSCount"
+        Me.txtSCount.Size = New System.Drawing.Size(48, 22)
+        Me.txtSCount.TabIndex = 5
+        Me.txtSCount.Text = "30"
+        '
+        'cmdSearch
+        '
+        Me.cmdSearch.Location = New System.Drawing.Point(643, 13)
+        Me.cmdSearch.Name = "cmdSearch"
+        Me.cmdSearch.Size = New System.Drawing.Size(99, 43)
+        Me.cmdSearch.TabIndex = 7
+        Me.cmdSearch.Text = "検索(&S)"
+        Me.cmdSearch.UseVisualStyleBackColor = True
+        '
+        'Label3
+        '
+        Me.Label3.AutoSize = True
+        Me.Label3.Location = New System.Drawing.Point(347, 25)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(67, 15)
+        Me.Label3.TabIndex = 4
+        Me.Label3.Text = "投与日数"
+        '
+        'txtSDay2
+        '
+        Me.txtSDay2.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
+        Me.txtSDay2.Location = New System.Drawing.Point(216, 21)
+        Me.txtSDay2.Name = "txtSDay2"
+        Me.txtSDay2.Size = New System.Drawing.Size(103, 22)
+        Me.txtSDay2.TabIndex = 3
+        Me.txtSDay2.Value = New Date(2015, 11, 7, 15, 43, 48, 613)
+        '
+        'Label2
+        '
+        Me.Label2.AutoSize = True
+        Me.Label2.Location = New System.Drawing.Point(181, 25)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(29, 15)
+        Me.Label2.TabIndex = 2
+        Me.Label2.Text = "から"
+        '
+        'txtSDay1
+        '
+        Me.txtSDay1.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
+        Me.txtSDay1.Location = New System.Drawing.Point(67, 21)
+        Me.txtSDay1.Name = "txtSDay1"
+        Me.txtSDay1.Size = New System.Drawing.Size(103, 22)
+        Me.txtSDay1.TabIndex = 1
+        Me.txtSDay1.Value = New Date(2015, 11, 7, 15, 43, 48, 613)
+        '
+        'Label1
+        '
+        Me.Label1.AutoSize = True
+        Me.Label1.Location = New System.Drawing.Point(9, 26)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(52, 15)
+        Me.Label1.TabIndex = 0
+        Me.Label1.Text = "対象日"
+        '
+        'Panel1
+        '
+        Me.Panel1.Controls.Add(Me.cmdEnd)
+        Me.Panel1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.Panel1.Location = New System.Drawing.Point(761, 3)
+        Me.Panel1.Name = "Panel1"
+        Me.Panel1.Size = New System.Drawing.Size(114, 61)
+        Me.Panel1.TabIndex = 1
+        '
+        'cmdEnd
+        '
+        Me.cmdEnd.Location = New System.Drawing.Point(3, 12)
+        Me.cmdEnd.Name = "cmdEnd"
+        Me.cmdEnd.Size = New System.Drawing.Size(99, 43)
+        Me.cmdEnd.TabIndex = 0
+        Me.cmdEnd.Text = "終了(&X)"
+        Me.cmdEnd.UseVisualStyleBackColor = True
+        '
+        'GroupBox2
+        '
+        Me.GroupBox2.Controls.Add(Me.dgvData)
+        Me.GroupBox2.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.GroupBox2.Location = New System.Drawing.Point(3, 70)
+        Me.GroupBox2.Name = "GroupBox2"
+        Me.GroupBox2.Size = New System.Drawing.Size(752, 451)
+        Me.GroupBox2.TabIndex = 2
+        Me.GroupBox2.TabStop = False
+        Me.GroupBox2.Text = "検索結果"
+        '
+        'dgvData
+        '
+        Me.dgvData.AllowUserToAddRows = False
+        Me.dgvData.AllowUserToDeleteRows = False
+        Me.dgvData.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
+        Me.dgvData.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.dgvData.Location = New System.Drawing.Point(3, 18)
+        Me.dgvData.Name = "dgvData"
+        Me.dgvData.ReadOnly = True
+        Me.dgvData.RowTemplate.Height = 21
+        Me.dgvData.Size = New System.Drawing.Size(746, 430)
+        Me.dgvData.TabIndex = 0
+        '
+        'GroupBox3
+        '
+        Me.GroupBox3.Controls.Add(Me.dgvData2)
+        Me.GroupBox3.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.GroupBox3.Location = New System.Drawing.Point(3, 527)
+        Me.GroupBox3.Name = "GroupBox3"
+        Me.GroupBox3.Size = New System.Drawing.Size(752, 95)
+        Me.GroupBox3.TabIndex = 3
+        Me.GroupBox3.TabStop = False
+        Me.GroupBox3.Text = "個人コメント"
+        '
+        'dgvData2
+        '
+        Me.dgvData2.AllowUserToAddRows = False
+        Me.dgvData2.AllowUserToDeleteRows = False
+        Me.dgvData2.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
+        Me.dgvData2.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.dgvData2.Location = New System.Drawing.Point(3, 18)
+        Me.dgvData2.Name = "dgvData2"
+        Me.dgvData2.ReadOnly = True
+        Me.dgvData2.RowTemplate.Height = 21
+        Me.dgvData2.Size = New System.Drawing.Size(746, 74)
+        Me.dgvData2.TabIndex = 0
+        '
+        'Panel2
+        '
+        Me.Panel2.Controls.Add(Me.cmdOut)
+        Me.Panel2.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.Panel2.Location = New System.Drawing.Point(761, 70)
+        Me.Panel2.Name = "Panel2"
+        Me.Panel2.Size = New System.Drawing.Size(114, 451)
+        Me.Panel2.TabIndex = 4
+        '
+        'cmdOut
+        '
+        Me.cmdOut.Location = New System.Drawing.Point(6, 18)
+        Me.cmdOut.Name = "cmdOut"
+        Me.cmdOut.Size = New System.Drawing.Size(99, 43)
+        Me.cmdOut.TabIndex = 1
+        Me.cmdOut.Text = "CSV出力(&O)"
+        Me.cmdOut.UseVisualStyleBackColor = True
+        '
+        'ToolStripMenuItem2
+        '
+        Me.ToolStripMenuItem2.Name = "ToolStripMenuItem2"
+        Me.ToolStripMenuItem2.Size = New System.Drawing.Size(213, 6)
+        '
+        'mnuHelpVerUp
+        '
+        Me.mnuHelpVerUp.Name = "mnuHelpVerUp"
+        Me.mnuHelpVerUp.Size = New System.Drawing.Size(216, 22)
+        Me.mnuHelpVerUp.Text = "バージョンアップ確認(&V)"
+        '
+        'frmMain
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 15.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(878, 651)
+        Me.Controls.Add(Me.TableLayoutPanel1)
+        Me.Controls.Add(Me.MenuStrip1)
+        Me.Font = New System.Drawing.Font("MS UI Gothic", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
+        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.MainMenuStrip = Me.MenuStrip1
+        Me.Margin = New System.Windows.Forms.Padding(4)
+        Me.Name = "frmMain"
+        Me.Text = "ORCA長期投与患者検索 "
+        Me.MenuStrip1.ResumeLayout(False)
+        Me.MenuStrip1.PerformLayout()
+        Me.TableLayoutPanel1.ResumeLayout(False)
+        Me.GroupBox1.ResumeLayout(False)
+        Me.GroupBox1.PerformLayout()
+        Me.Panel1.ResumeLayout(False)
+        Me.GroupBox2.ResumeLayout(False)
+        CType(Me.dgvData, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.GroupBox3.ResumeLayout(False)
+        CType(Me.dgvData2, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.Panel2.ResumeLayout(False)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents mnuFile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuFileEnd As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTool As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuToolORCA As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuToolOption As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuHelp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuHelpManual As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuHelpAbout As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents txtSDay2 As GarrolioDateTimePicker.GarrolioDateTimePicker
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents txtSDay1 As GarrolioDateTimePicker.GarrolioDateTimePicker
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents cmdEnd As System.Windows.Forms.Button
+    Friend WithEvents cmdSearch As System.Windows.Forms.Button
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents dgvData As System.Windows.Forms.DataGridView
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents txtSCount As System.Windows.Forms.TextBox
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents dgvData2 As System.Windows.Forms.DataGridView
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents cmdOut As System.Windows.Forms.Button
+    Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuHelpVerUp As System.Windows.Forms.ToolStripMenuItem
+
+End Class
