@@ -373,7 +373,7 @@ Public Class frmMain
                 End With
                 NpgsqlDataRdr.Close()
             End If
-            GroupBox2.Text = "検索結果  " + intCnt.ToString + "件"
+            GroupBox3.Text = "個人コメント  " + intCnt.ToString + "件"
             intRtn = 0
 
         Catch ex As Exception

@@ -1,0 +1,2 @@
+Public Class frmOption
+End Class
