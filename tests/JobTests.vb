@@ -109,13 +109,13 @@ Public Class JobTests
         SaveConnection("5432")
         Dim counts As New List(Of Integer)
         Dim seen = StartMain(Sub(f)
-                                 For Each strDays In {"", "3O"}
+                                 For Each strDays In {"", "3.5", "３０"}
                                      Search(f, strDays)
                                      counts.Add(f.dgvData.Rows.Count)
                                  Next
-                             End Sub, OK, OK)
-        Assert.Equal({"指定エラー|投与日数は、数字で指定して下さい。", "指定エラー|投与日数は、数字で指定して下さい。"}, seen.Skip(1))
-        Assert.Equal({0, 0}, counts)
+                             End Sub, OK, OK, OK)
+        Assert.Equal(Enumerable.Repeat("指定エラー|投与日数は、数字で指定して下さい。", 3), seen.Skip(1))
+        Assert.Equal({0, 0, 0}, counts)
     End Sub
 
     <Fact>

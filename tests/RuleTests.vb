@@ -15,9 +15,4 @@ Public Class RuleTests
     Public Sub Suryo_DropsThePaddingZerosOnly()
         Assert.Equal({"3", "1.5", "10", "0.25"}, {"3.00000", "1.50000", "10.00000", "0.25000"}.Select(Function(s) Convert_Suryo(s)))
     End Sub
-
-    <Fact>
-    Public Sub IsNumeric_TakesDigitsOnly()
-        Assert.Equal({True, True, False, False, False, False}, {"30", "7", "", "3.5", "-1", "３０"}.Select(Function(s) Is_Numeric(s)))
-    End Sub
 End Class
