@@ -133,7 +133,8 @@ Module basCommon
             Return -1
         End Try
         For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(strPage, "\d+(\.\d+){1,3}")
-            If New Version(m.Value) > verNew Then verNew = New Version(m.Value)
+            Dim ver As New Version(m.Value)
+            If ver > verNew Then verNew = ver
         Next
         If verNew > My.Application.Info.Version Then
             If MessageBox.Show("新しいバージョン " + verNew.ToString + " があります。" + vbCrLf + "ダウンロードページを開きますか？", "バージョンアップ確認", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.Yes Then
