@@ -4,7 +4,7 @@ Public Class frmMain
         Me.Close()
     End Sub
 
-    Private Sub cmbOut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOut.Click
+    Private Sub cmdOut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOut.Click
         Dim intRtn As Integer
         Dim strFileName As String
         Dim strDefFile As String
