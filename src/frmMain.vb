@@ -201,11 +201,11 @@ Public Class frmMain
     End Sub
 
     Private Sub mnuToolORCA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuToolORCA.Click
-        Dim dlgFrm2_2 As New frmORCASetting2_2
+        Dim dlgORCASetting As New frmORCASetting2_2
 
-        dlgFrm2_2.ShowInTaskbar = False
-        dlgFrm2_2.ShowDialog(Me)
-        dlgFrm2_2.Dispose()
+        dlgORCASetting.ShowInTaskbar = False
+        dlgORCASetting.ShowDialog(Me)
+        dlgORCASetting.Dispose()
     End Sub
 
     Private Function Set_Data(ByVal strWWSQL As String) As Integer
