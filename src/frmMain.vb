@@ -208,7 +208,7 @@ Public Class frmMain
         dlgORCASetting.Dispose()
     End Sub
 
-    Private Function Set_Data(ByVal strWWSQL As String) As Integer
+    Private Function Set_Data(ByVal strSQL As String) As Integer
         Dim intRtn As Integer = 0
         Dim intRows As Integer = 0
         Dim intCnt As Integer = 0
@@ -244,7 +244,7 @@ Public Class frmMain
             End With
 
             'レセプトヘッダー取得
-            intRtn = Execute_QueryNpgSQL(strWWSQL, 1)
+            intRtn = Execute_QueryNpgSQL(strSQL, 1)
             If Not NpgsqlDataRdr Is Nothing AndAlso NpgsqlDataRdr.HasRows Then
                 intRows = -1 : intCnt = 0
                 With Me.dgvData
@@ -304,7 +304,7 @@ Public Class frmMain
         Return intRtn
     End Function
 
-    Private Function Set_Data2(ByVal strWWSQL As String) As Integer
+    Private Function Set_Data2(ByVal strSQL As String) As Integer
         Dim intRtn As Integer = 0
         Dim intRows As Integer = 0
         Dim intCnt As Integer = 0
@@ -340,7 +340,7 @@ Public Class frmMain
             End With
 
             'コメント取得
-            intRtn = Execute_QueryNpgSQL(strWWSQL, 1)
+            intRtn = Execute_QueryNpgSQL(strSQL, 1)
             If Not NpgsqlDataRdr Is Nothing AndAlso NpgsqlDataRdr.HasRows Then
                 intRows = -1 : intCnt = 0
                 With Me.dgvData2
