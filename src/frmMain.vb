@@ -214,7 +214,7 @@ Public Class frmMain
         Dim intCnt As Integer = 0
         Dim i As Integer
         Dim strSCnt As String
-        Dim strLoginDate As String = ""
+        Dim strKaisu As String = ""
         Dim j As Integer
         Dim k As Integer
 
@@ -223,7 +223,7 @@ Public Class frmMain
         Dim strDayValue As String
 
         strSryDay = ""
-        strLoginDate = ""
+        strKaisu = ""
         strValue = ""
         strDayValue = ""
         Try
@@ -269,7 +269,7 @@ Public Class frmMain
                             strValue = "Day_" + j.ToString
                             If Val(NpgsqlDataRdr(strValue).ToString.Trim) > Val(strSCnt) Then
                                 strSryDay = NpgsqlDataRdr("sryym").ToString.Trim
-                                strLoginDate = NpgsqlDataRdr(strValue).ToString.Trim
+                                strKaisu = NpgsqlDataRdr(strValue).ToString.Trim
                                 strDayValue = strSryDay.Substring(0, 4) + "/" + strSryDay.Substring(4, 2) + "/" + j.ToString
                                 Exit Do
                             End If
@@ -282,7 +282,7 @@ Public Class frmMain
                         .Rows(intRows).Cells(7).Value = NpgsqlDataRdr("dname").ToString.Trim
 
                         .Rows(intRows).Cells(8).Value = Convert_Suryo(NpgsqlDataRdr("dsuryo").ToString.Trim)
-                        .Rows(intRows).Cells(9).Value = strLoginDate
+                        .Rows(intRows).Cells(9).Value = strKaisu
                         .Rows(intRows).Cells(10).Value = NpgsqlDataRdr("ptid").ToString.Trim
 
                         intCnt = intCnt + 1
