@@ -36,11 +36,7 @@ Public Class frmMain
         Dim strSQL4 As String
         Dim strSQL5 As String
         Dim strWhere As String = ""
-        Dim strWhere1 As String = ""
         Dim strWhere2 As String = ""
-        Dim strWhere3 As String = ""
-        Dim strWhere4 As String = ""
-        Dim strWheres As String = ""
         Dim strOrder As String = ""
         Dim strSDay1 As String
         Dim strSDay2 As String
@@ -61,8 +57,6 @@ Public Class frmMain
         strSQL3 = "SELECT DISTINCT ptnum,tbl_ptinf.ptid,tbl_ptinf.kananame,tbl_ptinf.name,tbl_ptinf.sex,tbl_ptinf.birthday,tbl_sryact.sryka,tbl_sryact.ptid, tbl_sryact.sryym, tbl_sryact.srykbn,tbl_sryact.zainum, tbl_sryact.srycd3 AS DCode , tbl_tensu.name AS Dname, tbl_sryact.srysuryo3 AS DSURYO, tbl_tensu.taniname AS Dtani, tbl_sryact.srykaisu3 AS DKAISU,Day_1,Day_2,Day_3,Day_4,Day_5,Day_6,Day_7,Day_8,Day_9,Day_10,Day_11,Day_12,Day_13,Day_14,Day_15,Day_16,Day_17,Day_18,Day_19,Day_20,Day_21,Day_22,Day_23,Day_24,Day_25,Day_26,Day_27,Day_28,Day_29,Day_30,Day_31  FROM tbl_sryact INNER JOIN tbl_tensu ON tbl_sryact.srycd3 = tbl_tensu.srycd INNER JOIN tbl_sryacct_main ON  tbl_sryact.ptid=tbl_sryacct_main.ptid and tbl_sryact.zainum=tbl_sryacct_main.zainum INNER JOIN tbl_ptnum on tbl_sryact.ptid=tbl_ptnum.ptid INNER JOIN tbl_ptinf ON tbl_sryact.ptid=tbl_ptinf.ptid"
         strSQL4 = "SELECT DISTINCT ptnum,tbl_ptinf.ptid,tbl_ptinf.kananame,tbl_ptinf.name,tbl_ptinf.sex,tbl_ptinf.birthday,tbl_sryact.sryka,tbl_sryact.ptid, tbl_sryact.sryym, tbl_sryact.srykbn,tbl_sryact.zainum, tbl_sryact.srycd4 AS DCode , tbl_tensu.name AS Dname, tbl_sryact.srysuryo4 AS DSURYO, tbl_tensu.taniname AS Dtani, tbl_sryact.srykaisu4 AS DKAISU,Day_1,Day_2,Day_3,Day_4,Day_5,Day_6,Day_7,Day_8,Day_9,Day_10,Day_11,Day_12,Day_13,Day_14,Day_15,Day_16,Day_17,Day_18,Day_19,Day_20,Day_21,Day_22,Day_23,Day_24,Day_25,Day_26,Day_27,Day_28,Day_29,Day_30,Day_31  FROM tbl_sryact INNER JOIN tbl_tensu ON tbl_sryact.srycd4 = tbl_tensu.srycd INNER JOIN tbl_sryacct_main ON  tbl_sryact.ptid=tbl_sryacct_main.ptid and tbl_sryact.zainum=tbl_sryacct_main.zainum INNER JOIN tbl_ptnum on tbl_sryact.ptid=tbl_ptnum.ptid INNER JOIN tbl_ptinf ON tbl_sryact.ptid=tbl_ptinf.ptid"
         strSQL5 = "SELECT DISTINCT ptnum,tbl_ptinf.ptid,tbl_ptinf.kananame,tbl_ptinf.name,tbl_ptinf.sex,tbl_ptinf.birthday,tbl_sryact.sryka,tbl_sryact.ptid, tbl_sryact.sryym, tbl_sryact.srykbn,tbl_sryact.zainum, tbl_sryact.srycd5 AS DCode , tbl_tensu.name AS Dname, tbl_sryact.srysuryo5 AS DSURYO, tbl_tensu.taniname AS Dtani, tbl_sryact.srykaisu5 AS DKAISU,Day_1,Day_2,Day_3,Day_4,Day_5,Day_6,Day_7,Day_8,Day_9,Day_10,Day_11,Day_12,Day_13,Day_14,Day_15,Day_16,Day_17,Day_18,Day_19,Day_20,Day_21,Day_22,Day_23,Day_24,Day_25,Day_26,Day_27,Day_28,Day_29,Day_30,Day_31  FROM tbl_sryact INNER JOIN tbl_tensu ON tbl_sryact.srycd5 = tbl_tensu.srycd INNER JOIN tbl_sryacct_main ON  tbl_sryact.ptid=tbl_sryacct_main.ptid and tbl_sryact.zainum=tbl_sryacct_main.zainum INNER JOIN tbl_ptnum on tbl_sryact.ptid=tbl_ptnum.ptid INNER JOIN tbl_ptinf ON tbl_sryact.ptid=tbl_ptinf.ptid"
-
-        strWheres = ""
 
         strWhere = " Where tbl_sryact.srykbn='21' AND tbl_sryact.sryym Between '" + strSDay1 + "' And '" + strSDay2 + "'"
 
@@ -88,11 +82,9 @@ Public Class frmMain
     End Sub
 
     Private Sub dgvData_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgvData.SelectionChanged
-        Dim intRow As Integer
         Dim intRtn As Integer
 
         If dgvData.Rows.Count > 1 Then
-            intRow = dgvData.CurrentCellAddress.Y
             intRtn = Set_Data_Comment()
         End If
 
@@ -216,7 +208,6 @@ Public Class frmMain
         Dim strSCnt As String
         Dim strKaisu As String = ""
         Dim j As Integer
-        Dim k As Integer
 
         Dim strValue As String
         Dim strSryDay As String
@@ -310,16 +301,13 @@ Public Class frmMain
         Dim intCnt As Integer = 0
         Dim i As Integer
         Dim strSCnt As String
-        Dim strLoginDate As String = ""
         Dim j As Integer
-        Dim k As Integer
 
         Dim strValue As String
         Dim strSryDay As String
         Dim strDayValue As String
 
         strSryDay = ""
-        strLoginDate = ""
         strValue = ""
         strDayValue = ""
         Try
@@ -355,7 +343,6 @@ Public Class frmMain
                             strValue = "Day_" + j.ToString
                             If NpgsqlDataRdr(strValue).ToString.Trim > "0" Then
                                 strSryDay = NpgsqlDataRdr("sryym").ToString.Trim
-                                strLoginDate = NpgsqlDataRdr(strValue).ToString.Trim
                                 strDayValue = strSryDay.Substring(0, 4) + "/" + strSryDay.Substring(4, 2) + "/" + j.ToString
                                 Exit Do
                             End If
