@@ -59,7 +59,11 @@ Public Module UI
 
     ''' <summary>Forgets the program's saved settings: the next start is a first start.</summary>
     Public Sub Reset()
-        If GetSetting(strAppName, "ORCA", "IPAddress", Nothing) IsNot Nothing OrElse GetSetting(strAppName, "Pass", "FirstDay", Nothing) IsNot Nothing Then DeleteSetting(strAppName)
+        Try
+            DeleteSetting(strAppName)
+        Catch ex As ArgumentException
+            'nothing saved yet
+        End Try
         NpgsqlDataRdr = Nothing
     End Sub
 
